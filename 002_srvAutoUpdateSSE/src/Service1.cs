@@ -13,6 +13,7 @@ using System.Xml;
 using Microsoft.Web.Administration;
 using System.Configuration.Install;
 using System.Data.SqlClient;
+using Application = System.Windows.Forms.Application;
 
 namespace srvAutoUpdateSSE
 {
