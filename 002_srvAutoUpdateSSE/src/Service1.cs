@@ -626,6 +626,7 @@ namespace srvAutoUpdateSSE
                 tbListaArqs.Columns.Add("X", typeof(string));
                 tbListaArqs.DefaultView.Sort = "X DESC";
                 bool Tentando = true;
+                ini.SetValue("AutoAtualiza", "ErroAtualiza", "");
                 try
                 {
                     _timer.Stop();
@@ -810,7 +811,6 @@ namespace srvAutoUpdateSSE
                         cliente = null;
                         ini.SetValue("AutoAtualiza", "DataAtualizou", dt.ToString("dd/MM/yyyy", _Idioma));
                         ini.SetValue("AutoAtualiza", "HoraAtualizou", iUltHora.ToString());
-                        ini.SetValue("AutoAtualiza", "ErroAtualiza", "");
                     }
                 }
             }

@@ -18,6 +18,10 @@ namespace srvAutoUpdateSSE.Tests
         // Application.ExecutablePath is the process's first argument.
         static Folder() { mono_runtime_set_main_args(1, new[] { Path.Combine(Bin, "srvAutoUpdateSSE.exe") }); }
 
+        // DataBaseTD's folder as OnStart makes it of "localhost:tabdef-tests\TABDEF.FDB": relative,
+        // so that 7z puts it under the working folder, the bin folder.
+        public const string TabDef = "TABDEF-TESTS\\";
+
         public static void ResetIis() { File.Copy(Path.Combine(Bin, "applicationHost.start.config"), Path.Combine(Bin, "applicationHost.config"), true); }
 
         public static XDocument Iis() { return XDocument.Load(Path.Combine(Bin, "applicationHost.config")); }
