@@ -240,7 +240,7 @@ namespace srvAutoUpdateSSE
                 try
                 {
                     System.Net.WebClient clint = new System.Net.WebClient();
-                    local = clint.OpenRead(Link) != null;
+                    using (Stream resposta = clint.OpenRead(Link)) { local = resposta != null; }
                 }
                 catch
                 {
@@ -253,7 +253,7 @@ namespace srvAutoUpdateSSE
                 try
                 {
                     System.Net.WebClient clint = new System.Net.WebClient();
-                    local = clint.OpenRead(Link) != null;
+                    using (Stream resposta = clint.OpenRead(Link)) { local = resposta != null; }
                 }
                 catch
                 {
@@ -266,7 +266,7 @@ namespace srvAutoUpdateSSE
                 try
                 {
                     System.Net.WebClient clint = new System.Net.WebClient();
-                    local = clint.OpenRead(Link) != null;
+                    using (Stream resposta = clint.OpenRead(Link)) { local = resposta != null; }
                 }
                 catch
                 {

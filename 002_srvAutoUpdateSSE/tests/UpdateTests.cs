@@ -53,6 +53,17 @@ namespace srvAutoUpdateSSE.Tests
         }
 
         [Fact]
+        public void RunAfterRunEndsAsTheCheckedConnectionsAreGivenBack()
+        {
+            File.WriteAllBytes(Bin("sse_igual.dll"), Repo.Dll("3.1.0.0"));
+            web.Put(Repo.Sseweb + "versao_sseweb.zip", Repo.VersionList("sse_igual.dll", "3.1.0.0"));
+            using (var svc = new Svc())
+                for (int run = 1; run <= 3; run++)
+                    Assert.True(System.Threading.Tasks.Task.Run(() => svc.Call("Atualizar", run)).Wait(30000), "run " + run);
+            Assert.Equal("3", new IniFile(Svc.ConfigIni).GetValue("AutoAtualiza", "HoraAtualizou"));
+        }
+
+        [Fact]
         public void OtherKindsAreUnpackedWhereTheyBelongAndTheRuntimeInstallerRuns()
         {
             web.Put(Repo.Sseweb + "versao_sseweb.zip", Repo.VersionList("tabdef.dll", "5.0", "wsprotocolo.dll", "5.0", "sse_aux_consulta.dll", "5.0",

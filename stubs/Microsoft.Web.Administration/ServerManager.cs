@@ -1,7 +1,7 @@
 // Stand-in for IIS's configuration library (Microsoft.Web.Administration), which no package
 // registry serves and whose host, IIS, these machines lack. It holds only the members that
 // srvAutoUpdateSSE calls. The configuration lives in applicationHost.config, in IIS's own layout,
-// in the program's base folder: read when a ServerManager is made (empty when the file is
+// in the program's folder: read when a ServerManager is made (empty when the file is
 // missing) and written by CommitChanges. Start() and Stop() of a pool or a site write that
 // object's state attribute into the file at once, leaving other pending changes pending.
 using System;
@@ -18,7 +18,9 @@ namespace Microsoft.Web.Administration
 
     public class ServerManager
     {
-        internal readonly string FilePath = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "applicationHost.config");
+        // The program's folder, as Application.StartupPath gives it: under mono-service the
+        // AppDomain's base folder is not the program's.
+        internal readonly string FilePath = Path.Combine(Path.GetDirectoryName(Path.GetFullPath(Environment.GetCommandLineArgs()[0])), "applicationHost.config");
         internal readonly XDocument Document;
 
         public ServerManager()

@@ -25,5 +25,14 @@ Namespace My
                 Return CType(Me("AutoUpdate_wsSCIM_Service1"), String)
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.WebServiceUrl), _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://localhost:8091/wsControle/Service1.asmx")> _
+        Public ReadOnly Property AutoUpdate_wsControle_Service1() As String
+            Get
+                Return CType(Me("AutoUpdate_wsControle_Service1"), String)
+            End Get
+        End Property
     End Class
 End Namespace
