@@ -1,6 +1,3 @@
-Imports System.Text
-Imports System.Threading
-
 ' Calls every operation of both clients once, and TimeLineG once more through its Async call and
 ' Completed event, against the addresses that App.config gives.
 Module Program

@@ -1,7 +1,3 @@
-Imports System.Threading
-Imports AutoUpdate
-Imports Xunit
-
 Public Class ClientTests
     Implements IDisposable
 

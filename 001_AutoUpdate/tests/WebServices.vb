@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
-
 ' The web services' stand-in (stubs/web-services/server.py) on a data folder of the test's own,
 ' on a free port of localhost.
 Public Class WebServices

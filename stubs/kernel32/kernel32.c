@@ -69,6 +69,7 @@ static void find(const char *text, const char *section, const char *key, const c
                 const char *k = b, *ke = eq, *v = eq + 1, *ve = e;
                 trim(&k, &ke);
                 trim(&v, &ve);
+                if (v == ve) v = ve = eq + 1; /* an empty value stands right after '=' */
                 if (!*line && same(k, ke, key)) { *line = p; *val = v; *vend = ve; }
             }
         }
@@ -108,9 +109,9 @@ long WritePrivateProfileString(const char *section, const char *key, const char 
     f = fopen(p, "wb");
     free(p);
     if (!f) { free(text); return 0; }
-    if (line) { /* the key's line: what stands after its value stays */
-        fwrite(text, 1, line - text, f);
-        fprintf(f, "%s=%s", key, val ? val : "");
+    if (line) { /* the key's line: only its value changes */
+        fwrite(text, 1, v - text, f);
+        fputs(val ? val : "", f);
         fputs(ve, f);
     } else if (sec) { /* a new key at the end of its section */
         fwrite(text, 1, end - text, f);
