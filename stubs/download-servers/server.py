@@ -3,7 +3,7 @@
 opens), which these machines cannot reach. A small HTTP proxy-style server: the service reaches
 it through the http_proxy setting, so that a request arrives as `GET http://host/path`. It serves
 ROOT/<host>/<path>: a file gives its bytes, a folder an empty answer (the host answers), and
-anything else 404.
+anything else an empty 404.
 
     python3 server.py ROOT PORT
 """
@@ -19,15 +19,13 @@ class Handler(BaseHTTPRequestHandler):
         host = url.hostname or self.headers.get("Host", "").split(":")[0]
         parts = [p for p in unquote(url.path).split("/") if p not in ("", ".", "..")]
         path = os.path.join(sys.argv[1], host, *parts)
+        status, body = 200, b""
         if os.path.isfile(path):
             with open(path, "rb") as f:
                 body = f.read()
-        elif host and os.path.isdir(path):
-            body = b""
-        else:
-            self.send_error(404)
-            return
-        self.send_response(200)
+        elif not host or not os.path.isdir(path):
+            status = 404
+        self.send_response(status)
         self.send_header("Content-Length", str(len(body)))
         self.end_headers()
         self.wfile.write(body)
