@@ -2,7 +2,7 @@
 # Starts srvAutoUpdateSSE as the Windows service manager would: under Mono's mono-service, in the
 # foreground, with an X display and MONO_IOMAP=all. The download servers' stand-in serves
 # DOWNLOADS (default: 002_srvAutoUpdateSSE/downloads) and the service reaches it through
-# http_proxy. SIGTERM to the pid in bin/.../srvAutoUpdateSSE.lock (or Ctrl-C) stops it: OnStop.
+# http_proxy. SIGTERM to the pid in bin/.../srvAutoUpdateSSE.lock stops it: OnStop.
 set -eu
 here=$(cd "$(dirname "$0")" && pwd)
 bin=$here/src/bin/Debug/net48
