@@ -203,18 +203,28 @@ namespace Microsoft.Web.Administration
         IEnumerator IEnumerable.GetEnumerator() { return GetEnumerator(); }
     }
 
-    public class ApplicationPool : ConfigurationElement
+    // A pool or a site: named, and started or stopped at once.
+    public abstract class StartableElement : ConfigurationElement
     {
-        private readonly ServerManager server;
+        internal readonly ServerManager Server;
         private readonly XElement collection;
 
-        internal ApplicationPool(ServerManager server, XElement collection, XElement element) : base(element)
+        internal StartableElement(ServerManager server, XElement collection, XElement element) : base(element)
         {
-            this.server = server;
+            Server = server;
             this.collection = collection;
         }
 
         public string Name { get { return Get("name"); } }
+
+        public void Start() { Server.WriteState(collection, Element, "Started"); }
+
+        public void Stop() { Server.WriteState(collection, Element, "Stopped"); }
+    }
+
+    public class ApplicationPool : StartableElement
+    {
+        internal ApplicationPool(ServerManager server, XElement collection, XElement element) : base(server, collection, element) { }
 
         public ManagedPipelineMode ManagedPipelineMode { set { Set("managedPipelineMode", value); } }
 
@@ -225,10 +235,6 @@ namespace Microsoft.Web.Administration
         public ApplicationPoolRecycling Recycling { get { return new ApplicationPoolRecycling(Path(Element, "recycling")); } }
 
         public ApplicationPoolProcessModel ProcessModel { get { return new ApplicationPoolProcessModel(Path(Element, "processModel")); } }
-
-        public void Start() { server.WriteState(collection, Element, "Started"); }
-
-        public void Stop() { server.WriteState(collection, Element, "Stopped"); }
     }
 
     public class ApplicationPoolRecycling : ConfigurationElement
@@ -290,43 +296,24 @@ namespace Microsoft.Web.Administration
         }
     }
 
-    public class Site : ConfigurationElement
+    public class Site : StartableElement
     {
-        private readonly ServerManager server;
-        private readonly XElement collection;
+        internal Site(ServerManager server, XElement collection, XElement element) : base(server, collection, element) { }
 
-        internal Site(ServerManager server, XElement collection, XElement element) : base(element)
-        {
-            this.server = server;
-            this.collection = collection;
-        }
-
-        public string Name { get { return Get("name"); } }
-
-        public ApplicationCollection Applications { get { return new ApplicationCollection(server, this); } }
-
-        public void Start() { server.WriteState(collection, Element, "Started"); }
-
-        public void Stop() { server.WriteState(collection, Element, "Stopped"); }
+        public ApplicationCollection Applications { get { return new ApplicationCollection(this); } }
     }
 
     public class ApplicationCollection
     {
-        private readonly ServerManager server;
         private readonly Site site;
-
-        internal ApplicationCollection(ServerManager server, Site site)
-        {
-            this.server = server;
-            this.site = site;
-        }
+        internal ApplicationCollection(Site site) { this.site = site; }
 
         public Application this[string path]
         {
             get
             {
                 XElement app = site.Element.Elements("application").FirstOrDefault(e => ServerManager.Same((string)e.Attribute("path"), path));
-                return app == null ? null : new Application(server, site, app);
+                return app == null ? null : new Application(site, app);
             }
         }
 
@@ -336,20 +323,14 @@ namespace Microsoft.Web.Administration
                 new XElement("virtualDirectory", new XAttribute("path", "/"), new XAttribute("physicalPath", physicalPath)));
             XElement last = site.Element.Elements("application").LastOrDefault();
             if (last == null) site.Element.AddFirst(app); else last.AddAfterSelf(app);
-            return new Application(server, site, app);
+            return new Application(site, app);
         }
     }
 
     public class Application : ConfigurationElement
     {
-        private readonly ServerManager server;
         private readonly Site site;
-
-        internal Application(ServerManager server, Site site, XElement element) : base(element)
-        {
-            this.server = server;
-            this.site = site;
-        }
+        internal Application(Site site, XElement element) : base(element) { this.site = site; }
 
         public string ApplicationPoolName { set { Set("applicationPool", value); } }
 
@@ -358,7 +339,7 @@ namespace Microsoft.Web.Administration
         public Configuration GetWebConfiguration()
         {
             string path = Get("path");
-            return server.Location(site.Name + (path == "/" ? "" : path));
+            return site.Server.Location(site.Name + (path == "/" ? "" : path));
         }
     }
 
