@@ -24,9 +24,9 @@ namespace srvAutoUpdateSSE.Tests
             using (var svc = new Svc(autoAtualiza: "Executa=S;" + Days("S") + ";Horas=1|5|9|;DataAtualizou=01/01/2000;HoraAtualizou=2;ErroAtualiza="))
             {
                 svc.Tick();
-                Assert.Equal(Ran, svc.Ini("ErroAtualiza"));
-                Assert.Equal("5", svc.Ini("HoraAtualizou"));
-                Assert.Equal(Today, svc.Ini("DataAtualizou"));
+                Assert.Equal(Ran, Svc.Ini("ErroAtualiza"));
+                Assert.Equal("5", Svc.Ini("HoraAtualizou"));
+                Assert.Equal(Today, Svc.Ini("DataAtualizou"));
             }
         }
 
@@ -39,8 +39,8 @@ namespace srvAutoUpdateSSE.Tests
             using (var svc = new Svc(autoAtualiza: executa + Days(today) + ";Horas=0|;DataAtualizou=01/01/2000;HoraAtualizou=;ErroAtualiza="))
             {
                 svc.Tick();
-                Assert.Equal("", svc.Ini("ErroAtualiza"));
-                Assert.Equal("01/01/2000", svc.Ini("DataAtualizou"));
+                Assert.Equal("", Svc.Ini("ErroAtualiza"));
+                Assert.Equal("01/01/2000", Svc.Ini("DataAtualizou"));
             }
         }
 
@@ -53,11 +53,11 @@ namespace srvAutoUpdateSSE.Tests
             using (var svc = new Svc(autoAtualiza: "Executa=S;" + Days("S") + ";Horas=" + slots + ";DataAtualizou=" + Today + ";HoraAtualizou=" + (now - 1) + ";ErroAtualiza="))
             {
                 svc.Tick();
-                Assert.Equal(Ran, svc.Ini("ErroAtualiza"));
-                Assert.Equal(now.ToString(), svc.Ini("HoraAtualizou"));
+                Assert.Equal(Ran, Svc.Ini("ErroAtualiza"));
+                Assert.Equal(now.ToString(), Svc.Ini("HoraAtualizou"));
                 new IniFile(Svc.ConfigIni).SetValue("AutoAtualiza", "ErroAtualiza", "");
                 svc.Tick();
-                Assert.Equal("", svc.Ini("ErroAtualiza"));
+                Assert.Equal("", Svc.Ini("ErroAtualiza"));
             }
         }
 

@@ -33,7 +33,7 @@ namespace srvAutoUpdateSSE.Tests
 
         private static FieldInfo Field(string name) { return typeof(Service1).GetField(name, BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public); }
 
-        public string Ini(string key) { return new IniFile(ConfigIni).GetValue("AutoAtualiza", key); }
+        public static string Ini(string key) { return new IniFile(ConfigIni).GetValue("AutoAtualiza", key); }
 
         // One tick of the service's timer.
         public void Tick() { Call("VerificaAtualizacao", null, null); }

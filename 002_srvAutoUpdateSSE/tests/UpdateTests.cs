@@ -46,10 +46,9 @@ namespace srvAutoUpdateSSE.Tests
             XDocument saved = Folder.Iis();
             Assert.Contains(saved.Descendants("isapiCgiRestriction").Elements("add"), e => (string)e.Attribute("description") == "sse_novo.dll" && (string)e.Attribute("path") == Bin("sse_novo.dll"));
             Assert.Contains(saved.Descendants("site").Elements("application"), a => (string)a.Attribute("path") == "/sse_novo" && (string)a.Attribute("applicationPool") == "pool_sydavia_sse_novo");
-            var ini = new IniFile(Svc.ConfigIni);
-            Assert.Equal(DateTime.Now.ToString("dd/MM/yyyy", new CultureInfo("pt-BR")), ini.GetValue("AutoAtualiza", "DataAtualizou"));
-            Assert.Equal("7", ini.GetValue("AutoAtualiza", "HoraAtualizou"));
-            Assert.Equal("", ini.GetValue("AutoAtualiza", "ErroAtualiza"));
+            Assert.Equal(DateTime.Now.ToString("dd/MM/yyyy", new CultureInfo("pt-BR")), Svc.Ini("DataAtualizou"));
+            Assert.Equal("7", Svc.Ini("HoraAtualizou"));
+            Assert.Equal("", Svc.Ini("ErroAtualiza"));
         }
 
         [Fact]
@@ -60,7 +59,7 @@ namespace srvAutoUpdateSSE.Tests
             using (var svc = new Svc())
                 for (int run = 1; run <= 3; run++)
                     Assert.True(System.Threading.Tasks.Task.Run(() => svc.Call("Atualizar", run)).Wait(30000), "run " + run);
-            Assert.Equal("3", new IniFile(Svc.ConfigIni).GetValue("AutoAtualiza", "HoraAtualizou"));
+            Assert.Equal("3", Svc.Ini("HoraAtualizou"));
         }
 
         [Fact]
@@ -82,7 +81,7 @@ namespace srvAutoUpdateSSE.Tests
             using (var svc = new Svc())
                 svc.Call("Atualizar", 3);
 
-            Assert.Equal("", Erro());
+            Assert.Equal("", Svc.Ini("ErroAtualiza"));
             Assert.True(File.Exists(Bin("tabdef.txt")));
             Assert.True(File.Exists(Bin("TABDEF-TESTS/tabdefweb.txt")));
             Assert.True(File.Exists(Bin("wsprotocolo.txt")));
@@ -96,15 +95,13 @@ namespace srvAutoUpdateSSE.Tests
             Assert.True(File.Exists(Bin("Protocolo/relatorios/ssereports.txt")));
         }
 
-        private static string Erro() { return new IniFile(Svc.ConfigIni).GetValue("AutoAtualiza", "ErroAtualiza"); }
-
         [Fact]
         public void NoHostAnsweringIsSemInternet()
         {
             Directory.Delete(Path.Combine(web.Root, "www.google.com"));
             Directory.Delete(Path.Combine(web.Root, "www.vendor.example"));
             using (var svc = new Svc()) svc.Call("Atualizar", 3);
-            Assert.Equal("Erro: Sem Internet", Erro());
+            Assert.Equal("Erro: Sem Internet", Svc.Ini("ErroAtualiza"));
         }
 
         [Fact]
@@ -116,8 +113,8 @@ namespace srvAutoUpdateSSE.Tests
                 svc.Call("Atualizar", 3);
                 Assert.True(((System.Timers.Timer)svc["_timer"]).Enabled);
             }
-            Assert.Equal("Erro", Erro());
-            Assert.Equal("01/01/2000", new IniFile(Svc.ConfigIni).GetValue("AutoAtualiza", "DataAtualizou"));
+            Assert.Equal("Erro", Svc.Ini("ErroAtualiza"));
+            Assert.Equal("01/01/2000", Svc.Ini("DataAtualizou"));
         }
 
         [Fact]
@@ -130,8 +127,8 @@ namespace srvAutoUpdateSSE.Tests
                 using (var svc = new Svc()) svc.Call("Atualizar", 3);
             }
             finally { File.Move(Bin("7z.exe.fora"), Bin("7z.exe")); }
-            Assert.Equal("Erro: Descompactando " + Bin("versao_sseweb.zip"), Erro());
-            Assert.Equal("3", new IniFile(Svc.ConfigIni).GetValue("AutoAtualiza", "HoraAtualizou"));
+            Assert.Equal("Erro: Descompactando " + Bin("versao_sseweb.zip"), Svc.Ini("ErroAtualiza"));
+            Assert.Equal("3", Svc.Ini("HoraAtualizou"));
         }
 
         public void Dispose()
