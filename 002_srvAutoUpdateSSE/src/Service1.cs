@@ -196,7 +196,7 @@ namespace srvAutoUpdateSSE
             {
                 try
                 {
-                    if (theNetwork.Send("www.google.com").Status != IPStatus.Success)
+                    if (theNetwork.Send("www.google.com").Status == IPStatus.Success)
                     {
                         local = true;
                     }
@@ -210,7 +210,7 @@ namespace srvAutoUpdateSSE
             {
                 try
                 {
-                    if (theNetwork.Send("www.vendor.example").Status != IPStatus.Success)
+                    if (theNetwork.Send("www.vendor.example").Status == IPStatus.Success)
                     {
                         local = true;
                     }
@@ -224,7 +224,7 @@ namespace srvAutoUpdateSSE
             {
                 try
                 {
-                    if (theNetwork.Send("www.vendor-mirror.example").Status != IPStatus.Success)
+                    if (theNetwork.Send("www.vendor-mirror.example").Status == IPStatus.Success)
                     {
                         local = true;
                     }
@@ -292,7 +292,7 @@ namespace srvAutoUpdateSSE
                 }
                 catch
                 {
-
+                    ini.SetValue("AutoAtualiza", "ErroAtualiza", "Erro: Executando " + Arquivo);
                 }
             }
 
@@ -332,33 +332,39 @@ namespace srvAutoUpdateSSE
             bool _rowdata = false;
             bool _primeira = false;
             dados.Reset();
-            while (reader.Read())
+            try
             {
-                if (!_rowdata)
-                    _rowdata = reader.Name == "ROWDATA";
-                if (_rowdata && reader.NodeType == XmlNodeType.Element && reader.HasAttributes)
+                while (reader.Read())
                 {
-                    while (reader.MoveToNextAttribute())
-                        if (reader.Name != "RowState")
-                        {
-                            if (reader.Name == "ARQUIVO")
+                    if (!_rowdata)
+                        _rowdata = reader.Name == "ROWDATA";
+                    if (_rowdata && reader.NodeType == XmlNodeType.Element && reader.HasAttributes)
+                    {
+                        while (reader.MoveToNextAttribute())
+                            if (reader.Name != "RowState")
                             {
-                                if (_primeira)
-                                    dados.Tables.Add(tabela);
-                                tabela = new System.Data.DataTable(reader.Value);
-                                tabela.Columns.Add("CAMPO", typeof(string));
-                                tabela.Columns.Add("CONTEUDO", typeof(string));
-                                if (!_primeira)
-                                    _primeira = true;
+                                if (reader.Name == "ARQUIVO")
+                                {
+                                    if (_primeira)
+                                        dados.Tables.Add(tabela);
+                                    tabela = new System.Data.DataTable(reader.Value);
+                                    tabela.Columns.Add("CAMPO", typeof(string));
+                                    tabela.Columns.Add("CONTEUDO", typeof(string));
+                                    if (!_primeira)
+                                        _primeira = true;
+                                }
+                                else
+                                {
+                                    tabela.Rows.Add(reader.Name, reader.Value);
+                                }
                             }
-                            else
-                            {
-                                tabela.Rows.Add(reader.Name, reader.Value);
-                            }
-                        }
+                    }
                 }
             }
-            reader.Close();
+            finally
+            {
+                reader.Close();
+            }
             dados.Tables.Add(tabela);
         }
 
@@ -490,7 +496,7 @@ namespace srvAutoUpdateSSE
                         {
                             if (_ListaHoras.GetItemCheckState(x) == CheckState.Checked)
                             {
-                                if (int.Parse(Hora) <= x)
+                                if (HoraAtual() >= x)
                                 {
                                     Atualizar(x);
                                     break;
@@ -556,6 +562,7 @@ namespace srvAutoUpdateSSE
         private bool ApagarArquivo(String Arquivo)
         {
             bool local = false;
+            int tentativas = 0;
             while (!local)
             {
                 try
@@ -565,7 +572,10 @@ namespace srvAutoUpdateSSE
                 }
                 catch
                 {
-                    local = false;
+                    // A missing folder leaves nothing to delete; a file that stays locked for 10 s ends the update in error.
+                    local = !File.Exists(Arquivo);
+                    if (!local && ++tentativas == 10) throw;
+                    if (!local) System.Threading.Thread.Sleep(1000);
                 }
             }
             return local;
@@ -635,6 +645,7 @@ namespace srvAutoUpdateSSE
                     if (!CheckForInternetConnection(strHTTP1))
                     {
                         LinkSite = strHTTP2;
+                        LinkSiteBD = strTABDEF2;
                         if (!CheckForInternetConnection(strHTTP2))
                         {
                             ini.SetValue("AutoAtualiza", "ErroAtualiza", "Erro: Todos os servidores de download estão fora do ar.");
@@ -782,8 +793,8 @@ namespace srvAutoUpdateSSE
                                             myIIS.checkDefaultSite(this._SiteIIS);
                                             myIIS.checkApplicationPool(RetornaPoolPadrao(strDLL) + this._complPOOL);
                                             myIIS.StopApplicationPool(RetornaPoolPadrao(strDLL) + this._complPOOL);
-                                            myIIS.checkISAPIRestriction(strDLL + this._complPOOL, Path.Combine(Local, strDLL));
-                                            myIIS.checkNewApp(Path.GetFileNameWithoutExtension(strDLL)+this._complPOOL, Local);
+                                            myIIS.checkISAPIRestriction(strDLL + this._complPOOL, Path.Combine(Local, VerSubDir(strDLL) + strDLL));
+                                            myIIS.checkNewApp(Path.GetFileNameWithoutExtension(strDLL)+this._complPOOL, Path.Combine(Local, VerSubDir(strDLL)));
                                             myIIS.SalvaConfiguracoes();
                                         }
                                         if (VerificarPools(strDLL, this._complPOOL))
@@ -809,8 +820,11 @@ namespace srvAutoUpdateSSE
                     {
                         _timer.Start();
                         cliente = null;
-                        ini.SetValue("AutoAtualiza", "DataAtualizou", dt.ToString("dd/MM/yyyy", _Idioma));
-                        ini.SetValue("AutoAtualiza", "HoraAtualizou", iUltHora.ToString());
+                        if (Tentando)
+                        {
+                            ini.SetValue("AutoAtualiza", "DataAtualizou", dt.ToString("dd/MM/yyyy", _Idioma));
+                            ini.SetValue("AutoAtualiza", "HoraAtualizou", iUltHora.ToString());
+                        }
                     }
                 }
             }

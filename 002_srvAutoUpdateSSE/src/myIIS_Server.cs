@@ -42,9 +42,6 @@ namespace srvAutoUpdateSSE
             ConfigurationSection cgiSection = this.IIS.GetApplicationHostConfiguration().GetSection("system.webServer/security/isapiCgiRestriction");
 
             ConfigurationElementCollection cgiRestrictionCollection = cgiSection.GetCollection();
-            // Allows every unlisted ISAPI and CGI module server-wide, on every call.
-            cgiRestrictionCollection.Attributes["notListedIsapisAllowed"].Value = true;
-            cgiRestrictionCollection.Attributes["notListedCgisAllowed"].Value = true;
 
             foreach (ConfigurationElement cgiRestriction in cgiRestrictionCollection)
             {                
@@ -272,7 +269,7 @@ namespace srvAutoUpdateSSE
             }
         }
 
-        public void StartSite(string siteName)
+        public bool StartSite(string siteName)
         {
             try
             {
@@ -281,9 +278,11 @@ namespace srvAutoUpdateSSE
                 {
                     site.Start();
                 }
+                return true;
             }
             catch
             {
+                return false;
             }
         }
 

@@ -26,7 +26,7 @@ namespace srvAutoUpdateSSE.Tests
             Assert.Equal("", (string)pool.Attribute("managedRuntimeVersion"));
             Assert.Equal("00:00:00", (string)pool.Element("processModel").Attribute("idleTimeout"));
             XElement restriction = saved.Descendants("isapiCgiRestriction").Single();
-            Assert.Equal("true", (string)restriction.Attribute("notListedIsapisAllowed"));
+            Assert.Equal("false", (string)restriction.Attribute("notListedIsapisAllowed"));
             Assert.Contains(restriction.Elements("add"), e => (string)e.Attribute("description") == "sse_novo.dll" && (string)e.Attribute("path") == "/srv/sse/sse_novo.dll" && (string)e.Attribute("allowed") == "true");
             XElement app = saved.Descendants("site").Single(s => (string)s.Attribute("name") == "Sydavia_SSE").Elements("application").Single(a => (string)a.Attribute("path") == "/sse_novo");
             Assert.Equal("pool_sydavia_sse_novo", (string)app.Attribute("applicationPool"));

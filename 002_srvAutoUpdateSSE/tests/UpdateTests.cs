@@ -1,4 +1,5 @@
 using System;
+using System.Diagnostics;
 using System.Globalization;
 using System.IO;
 using System.Linq;
@@ -30,9 +31,11 @@ namespace srvAutoUpdateSSE.Tests
             iis.CommitChanges();
             File.WriteAllBytes(Bin("Protocolo/sse_protocolo.dll"), Repo.Dll("1.0.0.1"));
             File.WriteAllBytes(Bin("sse_igual.dll"), Repo.Dll("3.1.0.0"));
-            web.Put(Repo.Sseweb + "versao_sseweb.zip", Repo.VersionList("sse_protocolo.dll", "1.0.0.2", "sse_igual.dll", "3.1.0.0", "sse_novo.dll", "1.0.0.0"));
+            Directory.CreateDirectory(Bin("Consulta"));
+            web.Put(Repo.Sseweb + "versao_sseweb.zip", Repo.VersionList("sse_protocolo.dll", "1.0.0.2", "sse_igual.dll", "3.1.0.0", "sse_novo.dll", "1.0.0.0", "sseweb.dll", "1.0.0.0"));
             web.Put(Repo.Sseweb + "sse_protocolo.zip", Repo.Zip("sse_protocolo.dll", Repo.Dll("1.0.0.2")));
             web.Put(Repo.Sseweb + "sse_novo.zip", Repo.Zip("sse_novo.dll", Repo.Dll("1.0.0.0")));
+            web.Put(Repo.Sseweb + "sseweb.zip", Repo.Zip("sseweb.dll", Repo.Dll("1.0.0.0")));
 
             using (var svc = new Svc(autoAtualiza: "ErroAtualiza=velho"))
                 svc.Call("Atualizar", 7);
@@ -46,6 +49,10 @@ namespace srvAutoUpdateSSE.Tests
             XDocument saved = Folder.Iis();
             Assert.Contains(saved.Descendants("isapiCgiRestriction").Elements("add"), e => (string)e.Attribute("description") == "sse_novo.dll" && (string)e.Attribute("path") == Bin("sse_novo.dll"));
             Assert.Contains(saved.Descendants("site").Elements("application"), a => (string)a.Attribute("path") == "/sse_novo" && (string)a.Attribute("applicationPool") == "pool_sydavia_sse_novo");
+            // A new DLL of a subfolder is registered where it was put.
+            Assert.Equal("1.0.0.0", Repo.Version(Bin("Consulta/sseweb.dll")));
+            Assert.Contains(saved.Descendants("isapiCgiRestriction").Elements("add"), e => (string)e.Attribute("description") == "sseweb.dll" && (string)e.Attribute("path") == Bin("Consulta\\sseweb.dll"));
+            Assert.Contains(saved.Descendants("site").Elements("application"), a => (string)a.Attribute("path") == "/sseweb" && (string)a.Element("virtualDirectory").Attribute("physicalPath") == Bin("Consulta\\"));
             Assert.Equal(DateTime.Now.ToString("dd/MM/yyyy", new CultureInfo("pt-BR")), Svc.Ini("DataAtualizou"));
             Assert.Equal("7", Svc.Ini("HoraAtualizou"));
             Assert.Equal("", Svc.Ini("ErroAtualiza"));
@@ -104,17 +111,37 @@ namespace srvAutoUpdateSSE.Tests
             Assert.Equal("Erro: Sem Internet", Svc.Ini("ErroAtualiza"));
         }
 
-        [Fact]
-        public void AFailureDuringTheUpdateIsErroAndRecordsNoRun()
+        [Theory]
+        [InlineData(false, "Erro")]
+        [InlineData(true, "Erro: Todos os servidores de download estão fora do ar.")]
+        public void AFailureDuringTheUpdateIsErroAndRecordsNoRun(bool serversDown, string erro)
         {
             web.Put(Repo.Sseweb + "versao_sseweb.zip", Repo.VersionList("sse_ausente.dll", "1.0.0.0"));
+            if (serversDown) Directory.Delete(Path.Combine(web.Root, "www.vendor.example"));
             using (var svc = new Svc(autoAtualiza: "DataAtualizou=01/01/2000"))
             {
                 svc.Call("Atualizar", 3);
                 Assert.True(((System.Timers.Timer)svc["_timer"]).Enabled);
             }
-            Assert.Equal("Erro", Svc.Ini("ErroAtualiza"));
+            Assert.Equal(erro, Svc.Ini("ErroAtualiza"));
             Assert.Equal("01/01/2000", Svc.Ini("DataAtualizou"));
+        }
+
+        [Fact]
+        public void AFileThatStaysLockedEndsTheRunInErro()
+        {
+            File.WriteAllBytes(Bin("sse_travado.dll"), Repo.Dll("1.0.0.1"));
+            web.Put(Repo.Sseweb + "versao_sseweb.zip", Repo.VersionList("sse_travado.dll", "1.0.0.2"));
+            web.Put(Repo.Sseweb + "sse_travado.zip", Repo.Zip("sse_travado.dll", Repo.Dll("1.0.0.2")));
+            // Immutable: not even root can delete it.
+            Process.Start("chattr", "+i \"" + Bin("sse_travado.dll") + "\"").WaitForExit();
+            try
+            {
+                using (var svc = new Svc())
+                    Assert.True(System.Threading.Tasks.Task.Run(() => svc.Call("Atualizar", 3)).Wait(30000));
+            }
+            finally { Process.Start("chattr", "-i \"" + Bin("sse_travado.dll") + "\"").WaitForExit(); }
+            Assert.Equal("Erro", Svc.Ini("ErroAtualiza"));
         }
 
         [Fact]
