@@ -572,10 +572,14 @@ namespace srvAutoUpdateSSE
                 }
                 catch
                 {
-                    // A missing folder leaves nothing to delete; a file that stays locked for 10 s ends the update in error.
+                    // A missing folder leaves nothing to delete.
                     local = !File.Exists(Arquivo);
-                    if (!local && ++tentativas == 10) throw;
-                    if (!local) System.Threading.Thread.Sleep(1000);
+                }
+                // A file that stays for 10 s ends the update in error.
+                if (!local)
+                {
+                    if (++tentativas == 10) throw new IOException("Arquivo travado: " + Arquivo);
+                    System.Threading.Thread.Sleep(1000);
                 }
             }
             return local;
