@@ -73,6 +73,7 @@ namespace srvAutoUpdateSSE
 
         protected override void OnStop()
         {
+            myIIS.Dispose();
             myIIS = null;
             ini = null;
             this._ListaHoras.Dispose();
@@ -556,6 +557,7 @@ namespace srvAutoUpdateSSE
                     break;
                 }
             }
+            oServerManager.Dispose();
             return local;
         }
 

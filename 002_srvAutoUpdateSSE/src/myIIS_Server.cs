@@ -18,6 +18,11 @@ namespace srvAutoUpdateSSE
             this.IIS = new ServerManager();
         }
 
+        public void Dispose()
+        {
+            this.IIS.Dispose();
+        }
+
         public bool checkDefaultSite(String siteName)
         {
             this.DefaultSite = this.IIS.Sites[siteName];
@@ -42,6 +47,9 @@ namespace srvAutoUpdateSSE
             ConfigurationSection cgiSection = this.IIS.GetApplicationHostConfiguration().GetSection("system.webServer/security/isapiCgiRestriction");
 
             ConfigurationElementCollection cgiRestrictionCollection = cgiSection.GetCollection();
+            // Only the listed ISAPI and CGI modules may run, server-wide.
+            cgiRestrictionCollection.Attributes["notListedIsapisAllowed"].Value = false;
+            cgiRestrictionCollection.Attributes["notListedCgisAllowed"].Value = false;
 
             foreach (ConfigurationElement cgiRestriction in cgiRestrictionCollection)
             {                

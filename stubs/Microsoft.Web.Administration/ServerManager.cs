@@ -16,7 +16,7 @@ namespace Microsoft.Web.Administration
 {
     public enum ManagedPipelineMode { Integrated = 0, Classic = 1 }
 
-    public class ServerManager
+    public class ServerManager : IDisposable
     {
         // The program's folder, as Application.StartupPath gives it: under mono-service the
         // AppDomain's base folder is not the program's.
@@ -46,6 +46,9 @@ namespace Microsoft.Web.Administration
         }
 
         public void CommitChanges() { Document.Save(FilePath); }
+
+        // Holds no file open: the file is read whole when made and written whole on commit.
+        public void Dispose() { }
 
         // Writes one object's state into the file as it stands on disk, as IIS does at once.
         internal void WriteState(XElement collection, XElement element, string state)
