@@ -13,4 +13,4 @@ python3 "$here/../stubs/download-servers/server.py" "$downloads" 8093 &
 srv=$!
 trap 'kill $srv' EXIT
 export http_proxy=http://127.0.0.1:8093 MONO_IOMAP=all
-xvfb-run -a mono "$bin/mono-service.exe" -l:"$bin/srvAutoUpdateSSE.lock" "$bin/srvAutoUpdateSSE.exe"
+xvfb-run -a -s -noreset mono "$bin/mono-service.exe" -l:"$bin/srvAutoUpdateSSE.lock" "$bin/srvAutoUpdateSSE.exe"
