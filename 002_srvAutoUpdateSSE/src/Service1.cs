@@ -590,6 +590,7 @@ namespace srvAutoUpdateSSE
         private bool IniciaPool(String Pool)
         {
             bool local = false;
+            int tentativas = 0;
             while (!local)
             {
                 try
@@ -600,6 +601,9 @@ namespace srvAutoUpdateSSE
                 catch
                 {
                     local = false;
+                    // A start that keeps failing for 10 s ends the update in error.
+                    if (++tentativas == 10) throw;
+                    System.Threading.Thread.Sleep(1000);
                 }
             }
             return local;
