@@ -240,7 +240,7 @@ namespace srvAutoUpdateSSE
                 Link = "http://www.google.com";
                 try
                 {
-                    System.Net.WebClient clint = new System.Net.WebClient();
+                    using (System.Net.WebClient clint = new System.Net.WebClient())
                     using (Stream resposta = clint.OpenRead(Link)) { local = resposta != null; }
                 }
                 catch
@@ -253,7 +253,7 @@ namespace srvAutoUpdateSSE
                 Link = "http://www.vendor.example";
                 try
                 {
-                    System.Net.WebClient clint = new System.Net.WebClient();
+                    using (System.Net.WebClient clint = new System.Net.WebClient())
                     using (Stream resposta = clint.OpenRead(Link)) { local = resposta != null; }
                 }
                 catch
@@ -266,7 +266,7 @@ namespace srvAutoUpdateSSE
                 Link = "http://www.vendor-mirror.example";
                 try
                 {
-                    System.Net.WebClient clint = new System.Net.WebClient();
+                    using (System.Net.WebClient clint = new System.Net.WebClient())
                     using (Stream resposta = clint.OpenRead(Link)) { local = resposta != null; }
                 }
                 catch
@@ -274,6 +274,7 @@ namespace srvAutoUpdateSSE
                     local = false;
                 }
             }
+            theNetwork.Dispose();
             return local;
         }
 
