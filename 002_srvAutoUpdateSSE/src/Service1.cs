@@ -50,13 +50,13 @@ namespace srvAutoUpdateSSE
         {
             myIIS = new myIIS_Server();
             ini = new IniFile(_FilesPath + "\\" + this._ConfigINI);
-            String S1 = ini.GetValue("Conexao", "DataBase");
-            int i1 = S1.IndexOf(":");
-            _DirBase = S1.Substring(i1 + 1, S1.Length - (i1 + 1)).ToUpper();
+            String strDataBase = ini.GetValue("Conexao", "DataBase");
+            int iDoisPontos = strDataBase.IndexOf(":");
+            _DirBase = strDataBase.Substring(iDoisPontos + 1, strDataBase.Length - (iDoisPontos + 1)).ToUpper();
             _DirBase = _DirBase.Replace("SECRETARIA.FDB", "").Replace("SIADADOS.FDB", "");
-            String S2 = ini.GetValue("Conexao", "DataBaseTD");
-            int i2 = S2.IndexOf(":");
-            _DirTabDef = S2.Substring(i2 + 1, S2.Length - (i2 + 1)).ToUpper();
+            String strDataBaseTD = ini.GetValue("Conexao", "DataBaseTD");
+            int iDoisPontosTD = strDataBaseTD.IndexOf(":");
+            _DirTabDef = strDataBaseTD.Substring(iDoisPontosTD + 1, strDataBaseTD.Length - (iDoisPontosTD + 1)).ToUpper();
             _DirTabDef = _DirTabDef.Replace("TABDEF.FDB", "");
             _SiteIIS = ini.GetValue("Conexao", "SITEIIS");
             if (_SiteIIS != "Sydavia_SSE")
