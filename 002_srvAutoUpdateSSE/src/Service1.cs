@@ -549,8 +549,7 @@ namespace srvAutoUpdateSSE
         {
             bool local = false;
             ServerManager oServerManager = new ServerManager();
-            ApplicationPoolCollection applicatioPools = oServerManager.ApplicationPools;
-            foreach (ApplicationPool ap in applicatioPools)
+            foreach (ApplicationPool ap in oServerManager.ApplicationPools)
             {
                 local = (ap.Name == RetornaPoolPadrao(ArquivoDLL) + ComplPOOL);
                 if (local)
