@@ -240,8 +240,8 @@ namespace srvAutoUpdateSSE
                 Link = "http://www.google.com";
                 try
                 {
-                    using (System.Net.WebClient clint = new System.Net.WebClient())
-                    using (Stream resposta = clint.OpenRead(Link)) { local = resposta != null; }
+                    using (System.Net.WebClient cliente = new System.Net.WebClient())
+                    using (Stream resposta = cliente.OpenRead(Link)) { local = resposta != null; }
                 }
                 catch
                 {
@@ -253,8 +253,8 @@ namespace srvAutoUpdateSSE
                 Link = "http://www.vendor.example";
                 try
                 {
-                    using (System.Net.WebClient clint = new System.Net.WebClient())
-                    using (Stream resposta = clint.OpenRead(Link)) { local = resposta != null; }
+                    using (System.Net.WebClient cliente = new System.Net.WebClient())
+                    using (Stream resposta = cliente.OpenRead(Link)) { local = resposta != null; }
                 }
                 catch
                 {
@@ -266,8 +266,8 @@ namespace srvAutoUpdateSSE
                 Link = "http://www.vendor-mirror.example";
                 try
                 {
-                    using (System.Net.WebClient clint = new System.Net.WebClient())
-                    using (Stream resposta = clint.OpenRead(Link)) { local = resposta != null; }
+                    using (System.Net.WebClient cliente = new System.Net.WebClient())
+                    using (Stream resposta = cliente.OpenRead(Link)) { local = resposta != null; }
                 }
                 catch
                 {
