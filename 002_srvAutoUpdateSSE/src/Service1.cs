@@ -696,12 +696,12 @@ namespace srvAutoUpdateSSE
                         {
                             strDLL = tbListaArqs.Rows[y].Field<String>("DLL");
                             strArquivoZIP = strDLL.Replace(".dll", ".zip").Replace(".exe",".zip");
-                            bool OPEN = (tbListaArqs.Rows[y].Field<String>("X") == "x");
+                            bool bATUALIZAR = (tbListaArqs.Rows[y].Field<String>("X") == "x");
                             bTABDEF = strArquivoZIP.Contains("tabdef");
-                            bWSPROT = strArquivoZIP.Contains("wsprotocolo") & OPEN;
-                            bSSEAUX = (strArquivoZIP.Contains("sse_aux_consulta") || strArquivoZIP.Contains("sseweb_aux")) & OPEN;
+                            bWSPROT = strArquivoZIP.Contains("wsprotocolo") & bATUALIZAR;
+                            bSSEAUX = (strArquivoZIP.Contains("sse_aux_consulta") || strArquivoZIP.Contains("sseweb_aux")) & bATUALIZAR;
 
-                            if (OPEN)
+                            if (bATUALIZAR)
                             {
                                 if (bTABDEF)
                                 {
@@ -745,19 +745,19 @@ namespace srvAutoUpdateSSE
                         {
                             strDLL = tbListaArqs.Rows[y].Field<String>("DLL");
                             strArquivoZIP = strDLL.Replace(".dll", ".zip").Replace(".exe", ".zip");
-                            bool OPEN = (tbListaArqs.Rows[y].Field<String>("X") == "x");
+                            bool bATUALIZAR = (tbListaArqs.Rows[y].Field<String>("X") == "x");
                             bTABDEF = strArquivoZIP.Contains("tabdef");
-                            bWSPROT = strArquivoZIP.Contains("wsprotocolo") & OPEN;
-                            bSSEAUX = (strArquivoZIP.Contains("sse_aux_consulta") || strArquivoZIP.Contains("sseweb_aux")) & OPEN;
-                            bRUNTIME = strArquivoZIP.Contains("runtime") & OPEN;
-                            bool bSSERELATORIOS = strArquivoZIP.Contains("ssereports") & OPEN;
+                            bWSPROT = strArquivoZIP.Contains("wsprotocolo") & bATUALIZAR;
+                            bSSEAUX = (strArquivoZIP.Contains("sse_aux_consulta") || strArquivoZIP.Contains("sseweb_aux")) & bATUALIZAR;
+                            bRUNTIME = strArquivoZIP.Contains("runtime") & bATUALIZAR;
+                            bool bSSERELATORIOS = strArquivoZIP.Contains("ssereports") & bATUALIZAR;
 
                             if (bRUNTIME)
                             {
                                 strArquivoRUNTIME = strDLL;
                             }
 
-                           if (OPEN)
+                           if (bATUALIZAR)
                             {
                                 if (bTABDEF)
                                 {
