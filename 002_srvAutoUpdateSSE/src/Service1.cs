@@ -617,7 +617,7 @@ namespace srvAutoUpdateSSE
             String strVersaoWeb = "";
             String strArquivoZIP = "";
             String strArquivoRUNTIME = "";
-            String strArquivoPARAMETROS = "";
+            String strMarcaX = "";
 
             bool bWSPROT = false;
             bool bTABDEF = false;
@@ -682,13 +682,13 @@ namespace srvAutoUpdateSSE
                                 if (strVersaoWeb.Trim() != strVersao.Trim())
                                 {
                                     iQtdeArqsAtualizarInicio += 1;
-                                    strArquivoPARAMETROS = "x";
+                                    strMarcaX = "x";
                                 }
                                 else
                                 {
-                                    strArquivoPARAMETROS = "";
+                                    strMarcaX = "";
                                 }
-                                tbListaArqs.Rows.Add(strDescricao, strVersao, strVersaoWeb, strDLL, strArquivoPARAMETROS);
+                                tbListaArqs.Rows.Add(strDescricao, strVersao, strVersaoWeb, strDLL, strMarcaX);
                             }
                         }
 
