@@ -794,7 +794,6 @@ namespace srvAutoUpdateSSE
                                 else
                                 {
                                     bSUBIRNOVODLL = !File.Exists(Path.Combine(Local, VerSubDir(strDLL) + strDLL));
-                                        // ApagarArquivo
                                     if (ApagarArquivo(Path.Combine(Local, VerSubDir(strDLL) + strDLL)))
                                     {
                                         File.Copy(Path.Combine(Local_ZIP, strDLL), Path.Combine(Local, VerSubDir(strDLL) + strDLL));
