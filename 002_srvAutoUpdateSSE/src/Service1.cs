@@ -601,7 +601,7 @@ namespace srvAutoUpdateSSE
                 catch
                 {
                     local = false;
-                    // A start that keeps failing for 10 s ends the update in error.
+                    // StartApplicationPool catches its own errors; only a call on myIIS, gone after OnStop, throws here: 10 tries, 1 s apart, then the update ends in error.
                     if (++tentativas == 10) throw;
                     System.Threading.Thread.Sleep(1000);
                 }
